@@ -683,7 +683,6 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
         If print = False Then
             CSS = "selectEntryDisabled"
 
-            txt.AddAttribute(HtmlTextWriterAttribute.Class, CSS)
             txt.AddAttribute(HtmlTextWriterAttribute.Id, "td" & IdNemotecnico & "_t" & IdValor & "_" & Diferenciador.ToString)
             ' The name is built from "btn_" and the ids, not from strNombre, so the button
             ' posts under a different key than the other fields.
@@ -703,6 +702,7 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
                 Case HtmlGenEnum.SoloEscritura
                     txt.AddAttribute(HtmlTextWriterAttribute.ReadOnly, "readonly")
             End Select
+            txt.AddAttribute(HtmlTextWriterAttribute.Class, CSS)
 
             If Script <> "" Then
                 ' The input is a submit button, and the appended "return false" stops the form

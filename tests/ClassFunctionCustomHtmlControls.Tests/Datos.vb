@@ -50,6 +50,13 @@ Module Datos
         Next
     End Sub
 
+    ''' <summary>
+    ''' The HTML without the line breaks and indents that HtmlTextWriter puts between tags.
+    ''' </summary>
+    Public Function Plano(ByVal html As String) As String
+        Return Regex.Replace(html, "\s*\n\s*", "")
+    End Function
+
     Public Function Cuenta(ByVal html As String, ByVal patron As String) As Integer
         Return Regex.Matches(html, patron).Count
     End Function
