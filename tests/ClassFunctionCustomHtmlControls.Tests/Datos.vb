@@ -23,6 +23,8 @@ Module Datos
     Public Function Pagina() As Page
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
         AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
+        ' Once System.Web starts, Mono's ConfigurationManager reads the site's config: with this
+        ' flag, the Web.config in .appPath (a copy of App.config), as under a web server.
         AppDomain.CurrentDomain.SetData(".:!MonoAspNetHostedApp!:.", "yes")
         HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("Default.aspx", "", New StringWriter()))
         Dim p As New Page
