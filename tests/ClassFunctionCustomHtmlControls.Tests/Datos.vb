@@ -79,8 +79,8 @@ Public Class Pregunta
         Ejecutar("INSERT INTO RespuestaValor VALUES (1, @p0, @p1, @p2, @p3, @p4, @p5)", IdFormato, IdSeccion, IdPregunta, Valor, IdControl, Comentario)
     End Sub
 
-    Public Sub Control(ByVal IdValor As Integer, ByVal IdControl As Integer, ByVal IdAccion As String, Optional ByVal Label As String = Nothing)
-        Ejecutar("INSERT INTO EtiquetaControl (IdEtiqueta, IdValor, IdControl, IdAccion, Longitud, Label) VALUES (@p0, @p1, @p2, @p3, 30, @p4)", IdEtiqueta, IdValor, IdControl, IdAccion, Label)
+    Public Sub Control(ByVal IdValor As Integer, ByVal IdControl As Integer, ByVal IdAccion As String)
+        Ejecutar("INSERT INTO EtiquetaControl (IdEtiqueta, IdValor, IdControl, IdAccion, Longitud) VALUES (@p0, @p1, @p2, @p3, 30)", IdEtiqueta, IdValor, IdControl, IdAccion)
     End Sub
 
     Public ReadOnly Property F As String
