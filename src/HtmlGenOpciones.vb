@@ -57,8 +57,8 @@ Public Class HtmlGenOpciones
                 thisString &= GetTextoLibre(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 3, intLong, print, tipo, Label, obligatorio)
 
             Case "16" '//FECHA SIN AÑO
-                ' RestarAños 0 makes the year list start at a fixed 2020 instead of a year
-                ' relative to today.
+                ' RestarAños 0 makes the year list start at the current year instead of a
+                ' year some years before it.
                 thisString &= GetDateTime(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, 0, Label, obligatorio)
 
             Case "17" '// COMBO
@@ -432,10 +432,10 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
             tw.InnerWriter.Write("aaaa")
             tw.RenderEndTag()
 
-            ' With RestarAños 0 the list starts at a fixed 2020. Otherwise it starts
+            ' With RestarAños 0 the list starts at the current year. Otherwise it starts
             ' RestarAños years before the current year: 18 gives the current year minus 18.
             If RestarAños = 0 Then
-                iniAño = 2020
+                iniAño = Date.Now().Year()
             Else
                 iniAño = Date.Now().Year() - RestarAños
             End If

@@ -115,16 +115,16 @@ Public Class HtmlObjects
                         If (strIdValor = strValorRdb) Then
                             ' The saved option's script is also written into strScript as a
                             ' page-level block that runs outside any click. The script is
-                            ' split on ";". For every part whose "false" appears after its
-                            ' first character, the whole script is lower-cased and appended
-                            ' once. The block is added to strScript even when no part matched.
+                            ' split on ";". Every part whose "false" appears after its first
+                            ' character is lower-cased and appended once. The block is added
+                            ' to strScript even when no part matched.
                             If strScriptOpcion <> "" Then
                                 Dim arStrRes As String()
                                 Dim strRes As String = ""
                                 arStrRes = strScriptOpcion.Split(";")
                                 For Each st As String In arStrRes
                                     If (st.ToLower.IndexOf("false") > 0) Then
-                                        strRes = strRes + strScriptOpcion.ToLower + ";"
+                                        strRes = strRes + st.ToLower + ";"
                                     End If
                                 Next
                                 strScript = strScript + "<script language='javascript' type='text/javascript'>" + strRes + "</script>"
@@ -142,7 +142,7 @@ Public Class HtmlObjects
                                 arStrRes = strScriptOpcion.Split(";")
                                 For Each st As String In arStrRes
                                     If (st.ToLower.IndexOf("false") > 0) Then
-                                        strRes = strRes + strScriptOpcion.ToLower + ";"
+                                        strRes = strRes + st.ToLower + ";"
                                     End If
                                 Next
                                 strScript = strScript + "<script language='javascript' type='text/javascript'>" + strRes + "</script>"
@@ -856,16 +856,15 @@ Public Class HtmlObjects
                     Case HtmlGenEnum.EdicionEnable
                         htmlTW.AddAttribute("onClick", strScriptOpcion + ";")
                         If (strIdValor = strValorRdb) Then
-                            ' This uses the same page-level replay as GetListRadio. The whole
-                            ' script is lower-cased and appended once per part with a later
-                            ' "false".
+                            ' This uses the same page-level replay as GetListRadio. Each part
+                            ' with a later "false" is lower-cased and appended once.
                             If strScriptOpcion <> "" Then
                                 Dim arStrRes As String()
                                 Dim strRes As String = ""
                                 arStrRes = strScriptOpcion.Split(";")
                                 For Each st As String In arStrRes
                                     If (st.ToLower.IndexOf("false") > 0) Then
-                                        strRes = strRes + strScriptOpcion.ToLower + ";"
+                                        strRes = strRes + st.ToLower + ";"
                                     End If
                                 Next
                                 strScript = strScript + "<script language='javascript' type='text/javascript'>" + strRes + "</script>"
@@ -881,7 +880,7 @@ Public Class HtmlObjects
                                 arStrRes = strScriptOpcion.Split(";")
                                 For Each st As String In arStrRes
                                     If (st.ToLower.IndexOf("false") > 0) Then
-                                        strRes = strRes + strScriptOpcion.ToLower + ";"
+                                        strRes = strRes + st.ToLower + ";"
                                     End If
                                 Next
                                 strScript = strScript + "<script language='javascript' type='text/javascript'>" + strRes + "</script>"
@@ -1426,6 +1425,9 @@ Public Class HtmlObjects
             Select Case tipo
                 Case HtmlGenEnum.SoloLectura
                     htmlTW.AddAttribute("onClick", "return false;")
+                    If (strValorRdb <> "" AndAlso i = strValorRdb) Then
+                        htmlTW.AddAttribute(HtmlTextWriterAttribute.Checked, "checked")
+                    End If
 
                 Case HtmlGenEnum.EdicionEnable
                     ' i is an Integer and strValorRdb a String, so VB converts the string to a
@@ -1570,11 +1572,11 @@ Public Class HtmlObjects
             Dim intYear As Integer
             Dim Currentyear As Integer
 
-            ' RestarAños 0 starts at the fixed year 2020. Otherwise the list starts RestarAños
+            ' RestarAños 0 starts at the current year. Otherwise the list starts RestarAños
             ' years before the current year; 18 leaves out the most recent 18 years. The list
             ' always runs down to 1930. A start year below 1930 gives only the "aaaa" option.
             If RestarAños = 0 Then
-                Currentyear = 2020
+                Currentyear = DateTime.Now.Year
             Else
                 Currentyear = DateTime.Now.Year - RestarAños
             End If

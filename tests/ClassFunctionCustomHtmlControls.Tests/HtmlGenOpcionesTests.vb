@@ -23,7 +23,7 @@ Public Class HtmlGenOpcionesTests
     End Sub
 
     <Fact>
-    Public Sub Codes04And16AreDatePickersWhoseYearsStartAt18YearsAgoOrAt2020()
+    Public Sub Codes04And16AreDatePickersWhoseYearsStartAt18YearsAgoOrThisYear()
         Dim conAños = Accion("04", "05/11/1990")
         Dim sinAños = Accion("16", "")
 
@@ -34,7 +34,7 @@ Public Class HtmlGenOpcionesTests
         Assert.Contains("<option value=""05"" selected=""selected"">", conAños)
         Assert.Contains("onchange=""copyDay(this, &#39;tdP1_t2_3&#39;)""", conAños)
         Assert.Contains("value=""dd/mm/aaaa""", sinAños)
-        Assert.Contains("<option value=""aaaa"">aaaa</option><option value=""2020"">", sinAños)
+        Assert.Contains("<option value=""aaaa"">aaaa</option><option value=""" & Date.Now.Year & """>", sinAños)
         Assert.DoesNotContain("selected=", sinAños)
     End Sub
 

@@ -165,6 +165,9 @@ Public Class HtmlObjectsTests
         Assert.Equal(3, Cuenta(r, "selected="))
         Assert.Contains("id=""tdP1_dat""", r)
         Assert.True(conRespuesta)
+        Dim h = NuevaPregunta("P2")
+        h.Responder("01/02/" & Date.Now.Year)
+        Assert.Contains("<option value=""" & Date.Now.Year & """ selected=""selected"">", html.GetDateTime(h.F, h.S, h.P, "P2", False, HtmlGenEnum.EdicionEnable, 1, 0, conRespuesta, 1))
     End Sub
 
     <Fact>
@@ -261,6 +264,7 @@ Public Class HtmlObjectsTests
         Assert.Contains("&nbsp;Dos&nbsp;<sub style=""font-size:9px"">2</sub>&nbsp;", radio)
         Assert.Contains("value=""1"" onClick=""return false;"" checked=""checked"" />", multiple)
         Assert.Equal(2, Cuenta(genero, "onClick=""return false;"""))
+        Assert.Contains("value=""1"" onClick=""return false;"" checked=""checked"" />", genero)
         Assert.Contains("disabled=""disabled""", html.GetDistritosLima(q.F, q.S, q.P, "P1", False, HtmlGenEnum.SoloLectura, 1, conRespuesta, 0, False))
         Assert.Contains("value=""5"" readonly=""readonly""", html.GetNumerico(q.F, q.S, q.P, "P1", 6, 3, 0, False, HtmlGenEnum.SoloLectura, 1, conRespuesta, 0, 1))
         Assert.Contains("value=""5"" readonly=""readonly""", html.GetComentario(q.F, q.S, q.P, "P1", 30, 50, False, HtmlGenEnum.SoloLectura, 1, conRespuesta, 0, ""))
