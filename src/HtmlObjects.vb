@@ -2139,13 +2139,13 @@ Public Class HtmlObjects
 
         For i As Integer = 0 To dt.Rows.Count - 1
             ' For "ACTUAL", the number is the 1-based row position of the referenced question
-            ' in dtPreguntas, so it follows that table's row order and needs the question to
-            ' be present. For "OTRO CASI", the number comes from ObtenerNroPreguntaOtroF. Tipo
-            ' is matched exactly and case-sensitively. Any other Tipo reuses the number from
-            ' the previous row, or 0 on the first.
+            ' in dtPreguntas, so it follows that table's row order. For "OTRO CASI", the
+            ' number comes from ObtenerNroPreguntaOtroF. Tipo is matched exactly and
+            ' case-sensitively. Any other Tipo, or an "ACTUAL" question absent from
+            ' dtPreguntas, reuses the number from the previous row, or 0 on the first.
             If dt.Rows(i)("Tipo").ToString().Equals("ACTUAL") Then
                 Dim rows() As DataRow = dtPreguntas.Select("IdPregunta = '" & dt.Rows(i)("IdPreguntaCalculo").ToString() & "'")
-                If Not rows Is Nothing Then
+                If rows.Length > 0 Then
                     Nro_Pregunta = dtPreguntas.Rows.IndexOf(rows(0)) + 1
                 End If
             ElseIf dt.Rows(i)("Tipo").ToString().Equals("OTRO CASI") Then

@@ -53,6 +53,7 @@ Public Class HtmlObjectsTests
         Dim r = Plano(html.GetListRadioV2(Preguntas(q, q2), q.F, q.S, q.P, "P1", False, HtmlGenEnum.Registro, 1, script, conRespuesta, "01", OptionMode.Vertical, 0))
 
         Assert.Contains("&nbsp;Desde " & Date.Now.AddMonths(-3).ToShortDateString() & " ( _____p.#2.3  * 2)&nbsp;", r)
+        Assert.Contains("( _____p.#0.3  * 2)", html.GetListRadioV2(Preguntas(q), q.F, q.S, q.P, "P1", False, HtmlGenEnum.Registro, 1, script, conRespuesta, "01", OptionMode.Vertical, 0))
     End Sub
 
     <Fact>
