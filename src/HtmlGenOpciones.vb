@@ -16,7 +16,6 @@ Public Class HtmlGenOpciones
     ''' Lookup source for the combo and district lists, one per generator instance.
     ''' </summary>
     Private objRespuesta As New BusinessLayer.CBRespuesta
-    Private objEtiqueta As New BusinessLayer.CBEtiqueta
 
 #Region " Principal "
 
@@ -26,64 +25,64 @@ Public Class HtmlGenOpciones
     ''' in the element ids. Code "01" and any unknown code return an empty string.
     ''' </summary>
     Public Function GetAccionRespuesta(ByVal IdAccion As String, ByVal IdCombo As Integer, ByVal strNombre As String, ByVal IdNemotecnico As String, ByVal strValor As String, ByVal IdControl As Integer, ByVal strComentario As String, ByVal intLong As Integer, ByVal intDecs As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnum, ByVal ScriptCombo As String, ByVal TextoCombo As String, ByVal IdIdioma As String, ByVal Label As String, ByVal match As Boolean, ByVal obligatorio As Integer) As String
-        Dim thisString As String = ""
+        Dim strTexto As String = ""
 
         Select Case IdAccion
             Case "01" '// ETIQUETA
-                thisString &= ""
+                strTexto &= ""
 
             Case "02" '// COMENTARIO
-                thisString &= GetComentario(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 20, intLong, print, tipo, Label, obligatorio)
+                strTexto &= GetComentario(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 20, intLong, print, tipo, Label, obligatorio)
 
             Case "04" '// FECHA
                 ' 18 is RestarAños here, so the year list starts 18 years before the current
                 ' year.
-                thisString &= GetDateTime(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, 18, Label, obligatorio)
+                strTexto &= GetDateTime(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, 18, Label, obligatorio)
 
             Case "05" '// NUMERICO
                 ' Codes "05" and "21" differ only in the last argument, allowZero. It is
                 ' passed through to the client parse call: 1 here, 0 for "21".
-                thisString &= GetNumerico(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 6, intLong, intDecs, print, tipo, Label, obligatorio, 1)
+                strTexto &= GetNumerico(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 6, intLong, intDecs, print, tipo, Label, obligatorio, 1)
 
             Case "07" '// Hora
                 ' Size 7 with a maximum length of 5 characters. The trailing 0 is the
                 ' Decimales argument.
-                thisString &= GetHora(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 7, 5, 0, print, tipo, Label, obligatorio)
+                strTexto &= GetHora(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 7, 5, 0, print, tipo, Label, obligatorio)
 
             Case "08" '// AÑO
-                thisString &= GetComboAño(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, Label, obligatorio)
+                strTexto &= GetComboAño(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, Label, obligatorio)
             Case "13" '// TextoLibre
                 ' 3 is the number of textarea rows, not a width.
-                thisString &= GetTextoLibre(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 3, intLong, print, tipo, Label, obligatorio)
+                strTexto &= GetTextoLibre(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 3, intLong, print, tipo, Label, obligatorio)
 
             Case "16" '//FECHA SIN AÑO
                 ' RestarAños 0 makes the year list start at the current year instead of a
                 ' year some years before it.
-                thisString &= GetDateTime(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, 0, Label, obligatorio)
+                strTexto &= GetDateTime(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, 0, Label, obligatorio)
 
             Case "17" '// COMBO
-                thisString &= GetCombo(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, IdCombo, print, tipo, ScriptCombo, TextoCombo, IdIdioma, Label, obligatorio)
+                strTexto &= GetCombo(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, IdCombo, print, tipo, ScriptCombo, TextoCombo, IdIdioma, Label, obligatorio)
 
             Case "18" '//BOTON
                 ' ScriptCombo doubles as the button's click script, and Label becomes its
                 ' caption.
-                thisString &= GetButton(IdNemotecnico, strValor, IdControl, print, tipo, ScriptCombo, Label, match)
+                strTexto &= GetButton(IdNemotecnico, strValor, IdControl, print, tipo, ScriptCombo, Label, match)
 
             Case "19" '//COMENTARIO MEDRA
                 ' Size 70, wider than the 20 used for plain comments.
-                thisString &= GetComentarioMedDRA(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 70, intLong, print, tipo, Label, obligatorio)
+                strTexto &= GetComentarioMedDRA(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 70, intLong, print, tipo, Label, obligatorio)
             Case "20" ' DISTRITO LIMA
                 ' The last argument chooses the district source. False here; "22" passes True.
-                thisString &= GetComboDistritoLima(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, ScriptCombo, TextoCombo, IdIdioma, Label, obligatorio, False)
+                strTexto &= GetComboDistritoLima(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, ScriptCombo, TextoCombo, IdIdioma, Label, obligatorio, False)
             Case "21" 'NUMERICO DECIMALES
-                thisString &= GetNumerico(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 6, intLong, intDecs, print, tipo, Label, obligatorio, 0)
+                strTexto &= GetNumerico(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, 6, intLong, intDecs, print, tipo, Label, obligatorio, 0)
             Case "22" 'DISTRITO LIMA SIN CALLAO
-                thisString &= GetComboDistritoLima(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, ScriptCombo, TextoCombo, IdIdioma, Label, obligatorio, True)
+                strTexto &= GetComboDistritoLima(strNombre & "_" & IdControl, IdNemotecnico, strValor, strComentario, IdControl, print, tipo, ScriptCombo, TextoCombo, IdIdioma, Label, obligatorio, True)
             Case Else
-                thisString &= ""
+                strTexto &= ""
         End Select
 
-        Return thisString
+        Return strTexto
 
     End Function
 
@@ -327,7 +326,6 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
         Dim strTamaño As String = "10"
         Dim strLongitudMaxima As String = "10"
         Dim strNameText As String
-        Dim strNameHiddenTable As String
         Dim index As Integer
         Dim ItValue As String
         Dim iniAño As Integer
@@ -341,7 +339,6 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
 
         Dim sw As New StringWriter()
         Dim tw As New HtmlTextWriter(sw)
-        strNameHiddenTable = strNombre
 
         ' Print mode renders three empty boxes of 2, 2 and 4 characters with no name, id or
         ' value. Nothing from them posts back, and the stored date is not shown.
@@ -583,10 +580,10 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
     ByVal TextoCombo As String, ByVal IdIdioma As String, ByVal Label As String, ByVal obligatorio As Integer) As String
 
         Dim strTipo As String = "text"
-        Dim strdata As DataTable
+        Dim dtCombo As DataTable
         Dim CSS As String
         Dim strTamaño As String = "50"
-        Dim strTamañoText As String = "50"
+        Dim strLongitudMaxima As String = "50"
         Dim dtRow As DataRow
         Dim strVal As String
 
@@ -602,7 +599,7 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
             tw.AddAttribute(HtmlTextWriterAttribute.Name, NombreId)
             tw.AddAttribute(HtmlTextWriterAttribute.Id, "td" & IdNemotecnico & "_t" & IdValor & "_" & Diferenciador.ToString)
             tw.AddAttribute(HtmlTextWriterAttribute.Size, strTamaño)
-            tw.AddAttribute(HtmlTextWriterAttribute.Maxlength, strTamañoText)
+            tw.AddAttribute(HtmlTextWriterAttribute.Maxlength, strLongitudMaxima)
             tw.AddAttribute(HtmlTextWriterAttribute.ReadOnly, "readonly")
             tw.RenderBeginTag(HtmlTextWriterTag.Input)
             tw.RenderEndTag()
@@ -610,7 +607,7 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
             CSS = "selectEntryDisabled"
             ' The rows must supply CodigoCombo and DescripcionParametro columns, and the list
             ' language follows IdIdioma.
-            strdata = objRespuesta.ObtenerParametrosIdioma(CodigoCombo, IdIdioma)
+            dtCombo = objRespuesta.ObtenerParametrosIdioma(CodigoCombo, IdIdioma)
 
             If obligatorio = 1 Then
                 tw.AddAttribute("Mandatory", "true")
@@ -649,7 +646,7 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
 
             tw.RenderEndTag()
 
-            For Each dtRow In strdata.Rows
+            For Each dtRow In dtCombo.Rows
                 tw.AddAttribute(HtmlTextWriterAttribute.Value, dtRow("CodigoCombo").ToString)
                 ' Selection needs an exact string match between the code and strComentario.
                 ' When nothing matches, the empty first option shows.
@@ -676,48 +673,48 @@ ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnu
     Public Function GetButton(ByVal IdNemotecnico As String, ByVal IdValor As String, ByVal Diferenciador As Integer, ByVal print As Boolean, ByVal tipo As HtmlGenEnum, ByVal Script As String, ByVal Label As String, ByVal match As Boolean) As String
         Dim CSS As String
 
-        Dim str As StringWriter = New StringWriter()
-        Dim txt As HtmlTextWriter = New HtmlTextWriter(str)
+        Dim sw As New StringWriter()
+        Dim tw As New HtmlTextWriter(sw)
 
         ' In print mode nothing is rendered and an empty string is returned.
         If print = False Then
             CSS = "selectEntryDisabled"
 
-            txt.AddAttribute(HtmlTextWriterAttribute.Id, "td" & IdNemotecnico & "_t" & IdValor & "_" & Diferenciador.ToString)
+            tw.AddAttribute(HtmlTextWriterAttribute.Id, "td" & IdNemotecnico & "_t" & IdValor & "_" & Diferenciador.ToString)
             ' The name is built from "btn_" and the ids, not from strNombre, so the button
             ' posts under a different key than the other fields.
-            txt.AddAttribute(HtmlTextWriterAttribute.Name, "btn_" & IdNemotecnico & "_" & IdValor & "_" & Diferenciador.ToString)
+            tw.AddAttribute(HtmlTextWriterAttribute.Name, "btn_" & IdNemotecnico & "_" & IdValor & "_" & Diferenciador.ToString)
 
             Select Case tipo
                 Case HtmlGenEnum.SoloLectura, HtmlGenEnum.SoloLecturaCombo
-                    txt.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled")
+                    tw.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled")
                 Case HtmlGenEnum.LecturaEscritura
                     ' Under LecturaEscritura the button is enabled only when match is True.
                     ' The stored value plays no part here.
                     If match = False Then
-                        txt.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled")
+                        tw.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled")
                     Else
                         CSS = "button"
                     End If
                 Case HtmlGenEnum.SoloEscritura
-                    txt.AddAttribute(HtmlTextWriterAttribute.ReadOnly, "readonly")
+                    tw.AddAttribute(HtmlTextWriterAttribute.ReadOnly, "readonly")
             End Select
-            txt.AddAttribute(HtmlTextWriterAttribute.Class, CSS)
+            tw.AddAttribute(HtmlTextWriterAttribute.Class, CSS)
 
             If Script <> "" Then
                 ' The input is a submit button, and the appended "return false" stops the form
                 ' post after the script runs. With an empty Script no onclick is written, and
                 ' a click submits the form.
-                txt.AddAttribute(HtmlTextWriterAttribute.Onclick, Script & ";return false;")
+                tw.AddAttribute(HtmlTextWriterAttribute.Onclick, Script & ";return false;")
             End If
 
-            txt.AddAttribute(HtmlTextWriterAttribute.Type, "submit")
-            txt.AddAttribute(HtmlTextWriterAttribute.Value, Label)
-            txt.RenderBeginTag(HtmlTextWriterTag.Input)
-            txt.RenderEndTag()
+            tw.AddAttribute(HtmlTextWriterAttribute.Type, "submit")
+            tw.AddAttribute(HtmlTextWriterAttribute.Value, Label)
+            tw.RenderBeginTag(HtmlTextWriterTag.Input)
+            tw.RenderEndTag()
         End If
 
-        Return str.ToString()
+        Return sw.ToString()
     End Function
 
 #End Region
@@ -931,7 +928,7 @@ ByVal Diferenciador As Integer, ByVal Tamaño As Integer, ByVal LongitudMaxima A
             strTexto = Label & " " & strTexto
         End If
 
-        Dim objScriptSource As New System.Text.StringBuilder
+        Dim objScriptSource As New StringBuilder
         ' Binds the jQuery autocomplete plugin to AutocompleteData.ashx for this input.
         ' minChars 3 means no lookup until three characters are typed, and max 15 caps the
         ' suggestion list.
@@ -957,10 +954,10 @@ ByVal Diferenciador As Integer, ByVal Tamaño As Integer, ByVal LongitudMaxima A
     ByVal TextoCombo As String, ByVal IdIdioma As String, ByVal Label As String, ByVal obligatorio As Integer, ByVal ExcCallao As Boolean) As String
 
         Dim strTipo As String = "text"
-        Dim strdata As DataTable
+        Dim dtDistrito As DataTable
         Dim CSS As String
         Dim strTamaño As String = "50"
-        Dim strTamañoText As String = "50"
+        Dim strLongitudMaxima As String = "50"
         Dim dtRow As DataRow
         Dim strVal As String
 
@@ -975,19 +972,18 @@ ByVal Diferenciador As Integer, ByVal Tamaño As Integer, ByVal LongitudMaxima A
             tw.AddAttribute(HtmlTextWriterAttribute.Name, NombreId)
             tw.AddAttribute(HtmlTextWriterAttribute.Id, "td" & IdNemotecnico & "_t" & IdValor & "_" & Diferenciador.ToString)
             tw.AddAttribute(HtmlTextWriterAttribute.Size, strTamaño)
-            tw.AddAttribute(HtmlTextWriterAttribute.Maxlength, strTamañoText)
+            tw.AddAttribute(HtmlTextWriterAttribute.Maxlength, strLongitudMaxima)
             tw.AddAttribute(HtmlTextWriterAttribute.ReadOnly, "readonly")
             tw.RenderBeginTag(HtmlTextWriterTag.Input)
             tw.RenderEndTag()
         Else
             CSS = "selectEntryDisabled"
-            strdata = Nothing
             ' ExcCallao picks the source table. Both sources must supply CodigoUbigeo and
             ' DescripcionUbigeo columns.
             If ExcCallao = False Then
-                strdata = objRespuesta.ObtenerDistritos("0011501")
+                dtDistrito = objRespuesta.ObtenerDistritos("0011501")
             Else
-                strdata = objRespuesta.ObtenerDistritoLimaExcCallao
+                dtDistrito = objRespuesta.ObtenerDistritoLimaExcCallao
             End If
 
             If obligatorio = 1 Then
@@ -1021,7 +1017,7 @@ ByVal Diferenciador As Integer, ByVal Tamaño As Integer, ByVal LongitudMaxima A
 
             tw.RenderEndTag()
 
-            For Each dtRow In strdata.Rows
+            For Each dtRow In dtDistrito.Rows
                 tw.AddAttribute(HtmlTextWriterAttribute.Value, dtRow("CodigoUbigeo").ToString)
                 ' The stored district code must match CodigoUbigeo exactly for the option to
                 ' be selected.
