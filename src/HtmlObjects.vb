@@ -16,7 +16,7 @@ Public Class HtmlObjects
     Private objRespuesta As New CBRespuesta
     Private objEtiqueta As New CBEtiqueta
     Private objFormato As New CBFormato
-    Private obj_HtmlGenOpciones As New HtmlGenOpciones
+    Private objHtmlGenOpciones As New HtmlGenOpciones
 
     ''' <summary>
     ''' Builds a radio list for one question, with one input per row of ObtenerOpcionesPregunta.
@@ -215,10 +215,10 @@ Public Class HtmlObjects
                     ' Only the saved option gets its saved comment and True. Every other
                     ' option's controls get an empty comment and False.
                     If (strIdValor = strValorRdb) Then
-                        htmlTW.Write(obj_HtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
+                        htmlTW.Write(objHtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
                                                                            IdControl, strComentario, intLongitud, intDecimales, print, tipo, strScriptCtrl, strValorPorDefecto, IdIdioma, strLabel, True, intObligatorio))
                     Else
-                        htmlTW.Write(obj_HtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
+                        htmlTW.Write(objHtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
                                                                            IdControl, "", intLongitud, intDecimales, print, tipo, strScriptCtrl, strValorPorDefecto, IdIdioma, strLabel, False, intObligatorio))
                     End If
                     '///////////////////////////////////////////////////////////////////////////////
@@ -309,7 +309,7 @@ Public Class HtmlObjects
             htmlTW.AddAttribute(HtmlTextWriterAttribute.Border, "0")
             htmlTW.RenderBeginTag(HtmlTextWriterTag.Table)
 
-            Dim strNemotecnicoRadio As String = "V" + IdFormato.Replace("-", "_") + IdSeccion.Replace("-", "_") + IdPregunta.Replace("-", "_")
+            Dim strNemotecnico As String = "V" + IdFormato.Replace("-", "_") + IdSeccion.Replace("-", "_") + IdPregunta.Replace("-", "_")
             ' dtValores may hold one row per checked value, so no single value is picked here.
             If (tipo <> HtmlGenEnum.Registro) Then
                 'Trae el valor de la respuesta
@@ -344,7 +344,7 @@ Public Class HtmlObjects
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Id, "td" + IdNemotecnico + "_" + strIdValor)
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Type, strType)
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Class, strTypeCss)
-                htmlTW.AddAttribute(HtmlTextWriterAttribute.Name, strNemotecnicoRadio.ToUpper())
+                htmlTW.AddAttribute(HtmlTextWriterAttribute.Name, strNemotecnico.ToUpper())
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Value, strIdValor)
 
                 Select Case tipo
@@ -488,7 +488,7 @@ Public Class HtmlObjects
 
                     ' isSelectedValorPorDefecto is True only for boxes matched above, and is
                     ' always False in Registro.
-                    htmlTW.Write(obj_HtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
+                    htmlTW.Write(objHtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnico.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
                                                                          IdControl, strComentario, intLongitud, intDecimales, print, tipo, strScriptCtrl, strValorPorDefecto, IdIdioma, strLabel, isSelectedValorPorDefecto, intObligatorio))
 
 
@@ -568,7 +568,7 @@ Public Class HtmlObjects
             htmlTW.AddAttribute(HtmlTextWriterAttribute.Border, "0")
             htmlTW.RenderBeginTag(HtmlTextWriterTag.Table)
 
-            Dim strNemotecnicoRadio As String = "V" + IdFormato.Replace("-", "_") + IdSeccion.Replace("-", "_") + IdPregunta.Replace("-", "_")
+            Dim strNemotecnico As String = "V" + IdFormato.Replace("-", "_") + IdSeccion.Replace("-", "_") + IdPregunta.Replace("-", "_")
             If (tipo <> HtmlGenEnum.Registro) Then
                 'Trae el valor de la respuesta
                 dtValores = objRespuesta.ObtenerRespuestaValor(IdCabecera, IdFormato, IdSeccion, IdPregunta)
@@ -603,7 +603,7 @@ Public Class HtmlObjects
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Id, "td" + IdNemotecnico + "_" + strIdValor)
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Type, strType)
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Class, strTypeCss)
-                htmlTW.AddAttribute(HtmlTextWriterAttribute.Name, strNemotecnicoRadio.ToUpper())
+                htmlTW.AddAttribute(HtmlTextWriterAttribute.Name, strNemotecnico.ToUpper())
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Value, strIdValor)
 
                 Select Case tipo
@@ -732,7 +732,7 @@ Public Class HtmlObjects
 
                     End If
 
-                    htmlTW.Write(obj_HtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
+                    htmlTW.Write(objHtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnico.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
                                                                          IdControl, strComentario, intLongitud, intDecimales, print, tipo, strScriptCtrl, strValorPorDefecto, IdIdioma, strLabel, isSelectedValorPorDefecto, intObligatorio))
 
 
@@ -941,10 +941,10 @@ Public Class HtmlObjects
                         End If
                     End If
                     If (strIdValor = strValorRdb) Then
-                        htmlTW.Write(obj_HtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
+                        htmlTW.Write(objHtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
                                                                            IdControl, strComentario, intLongitud, intDecimales, print, tipo, strScriptCtrl, strValorPorDefecto, IdIdioma, strLabel, True, intObligatorio))
                     Else
-                        htmlTW.Write(obj_HtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
+                        htmlTW.Write(objHtmlGenOpciones.GetAccionRespuesta(strAccion, intIdCombo, strNemotecnicoRadio.ToUpper() + "_" + strIdValor, IdNemotecnico, strIdValor, _
                                                                            IdControl, "", intLongitud, intDecimales, print, tipo, strScriptCtrl, strValorPorDefecto, IdIdioma, strLabel, False, intObligatorio))
 
                     End If
@@ -1008,8 +1008,6 @@ Public Class HtmlObjects
         Dim strType As String = "text"
         Dim strClase As String
         Dim strNemotecnico As String
-        Dim strSize As String = "50"
-        Dim strMaxlength As String = "50"
 
         Dim sw As New StringWriter()
         Dim htmlTW As New HtmlTextWriter(sw)
@@ -1283,7 +1281,6 @@ Public Class HtmlObjects
         Dim strTypeRadio As String = "radio"
         Dim strClase As String
         Dim strNemotecnicoCombo As String = ""
-        Dim strHtmlRet As String
 
         Dim sw As New StringWriter()
         Dim htmlTW As New HtmlTextWriter(sw)
@@ -1293,8 +1290,7 @@ Public Class HtmlObjects
         If (print) Then
             strClase = "textboxEntryPrint"
 
-            Dim dtCombo As DataTable = Nothing
-            dtCombo = objRespuesta.ObtenerParametrosIdioma(IdCombo, IdIdioma)
+            Dim dtCombo As DataTable = objRespuesta.ObtenerParametrosIdioma(IdCombo, IdIdioma)
             For Each row As DataRow In dtCombo.Rows
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Type, strTypeRadio)
                 htmlTW.RenderBeginTag(HtmlTextWriterTag.Input)
@@ -1318,8 +1314,7 @@ Public Class HtmlObjects
                 End If
             End If
 
-            Dim dtCombo As DataTable = Nothing
-            dtCombo = objRespuesta.ObtenerParametrosIdioma(IdCombo, IdIdioma)
+            Dim dtCombo As DataTable = objRespuesta.ObtenerParametrosIdioma(IdCombo, IdIdioma)
 
             htmlTW.AddAttribute(HtmlTextWriterAttribute.Class, strClase)
             htmlTW.AddAttribute(HtmlTextWriterAttribute.Id, "td" + IdNemotecnico + "_t")
@@ -1360,8 +1355,7 @@ Public Class HtmlObjects
             End If
 
         End If
-        strHtmlRet = sw.ToString()
-        Return strHtmlRet
+        Return sw.ToString()
     End Function
 
     ''' <summary>
@@ -1570,17 +1564,17 @@ Public Class HtmlObjects
             htmlTW.RenderEndTag()
 
             Dim intYear As Integer
-            Dim Currentyear As Integer
+            Dim iniAño As Integer
 
             ' RestarAños 0 starts at the current year. Otherwise the list starts RestarAños
             ' years before the current year; 18 leaves out the most recent 18 years. The list
             ' always runs down to 1930. A start year below 1930 gives only the "aaaa" option.
             If RestarAños = 0 Then
-                Currentyear = DateTime.Now.Year
+                iniAño = DateTime.Now.Year
             Else
-                Currentyear = DateTime.Now.Year - RestarAños
+                iniAño = DateTime.Now.Year - RestarAños
             End If
-            For intYear = Currentyear To 1930 Step -1
+            For intYear = iniAño To 1930 Step -1
 
                 htmlTW.AddAttribute(HtmlTextWriterAttribute.Value, intYear.ToString)
                 ' Preselection happens only in EdicionEnable and SoloLectura. In other modes
@@ -1762,15 +1756,13 @@ Public Class HtmlObjects
         Dim htmlTW As New HtmlTextWriter(sw)
 
         strNemotecnico = "V" + IdFormato.Replace("-", "_") + IdSeccion.Replace("-", "_") + IdPregunta.Replace("-", "_")
-        'start evento1: controla que el numero a ingresar sean solo numericos
-        Dim evento1 As String = "return blockNonNumbers(this, event, true, false);"
-        'end evento1
-        'start evento2: activa para que pueda ingresar decimales
-        Dim evento2 As String = "extractNumber(this," & Decimales & ",false);"
-        'end evento2
+        ' controla que el numero a ingresar sean solo numericos
+        Dim strOnKeyPress As String = "return blockNonNumbers(this, event, true, false);"
+        ' activa para que pueda ingresar decimales
+        Dim strOnKeyUp As String = "extractNumber(this," & Decimales & ",false);"
 
-        'begin evento3: si nada es insertado en la caja de numero, debe escribir 0
-        Dim evento3 As String = "extractNumber(this," & Decimales & ",false);parse(this," & allowZero & ");"
+        ' si nada es insertado en la caja de numero, debe escribir 0
+        Dim strOnBlur As String = "extractNumber(this," & Decimales & ",false);parse(this," & allowZero & ");"
 
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Class, strClase)
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Type, strType)
@@ -1778,9 +1770,9 @@ Public Class HtmlObjects
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Id, "td" + IdNemotecnico + "_t")
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Size, Tamaño.ToString())
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Maxlength, LongitudMaxima.ToString())
-        htmlTW.AddAttribute("onkeypress", evento1)
-        htmlTW.AddAttribute("onkeyup", evento2)
-        htmlTW.AddAttribute("onblur", evento3)
+        htmlTW.AddAttribute("onkeypress", strOnKeyPress)
+        htmlTW.AddAttribute("onkeyup", strOnKeyUp)
+        htmlTW.AddAttribute("onblur", strOnBlur)
 
         If (tipo <> HtmlGenEnum.Registro) Then
             Dim strValorPorDefecto As String = ""
@@ -1921,8 +1913,8 @@ Public Class HtmlObjects
 
         Dim strNemotecnico As String
         Dim strClase As String
-        Dim evento1 As String
-        Dim evento2 As String
+        Dim strOnKeyDown As String
+        Dim strOnKeyUp As String
 
         If (print) Then
             strClase = "textoLibrePrint"
@@ -1934,15 +1926,15 @@ Public Class HtmlObjects
         Dim htmlTW As New HtmlTextWriter(sw)
 
         strNemotecnico = "V" + IdFormato.Replace("-", "_") + IdSeccion.Replace("-", "_") + IdPregunta.Replace("-", "_")
-        evento1 = "limitText(this, '" + LongitudMaxima.ToString() + "');"
-        evento2 = "limitText(this, '" + LongitudMaxima.ToString() + "');"
+        strOnKeyDown = "limitText(this, '" + LongitudMaxima.ToString() + "');"
+        strOnKeyUp = "limitText(this, '" + LongitudMaxima.ToString() + "');"
 
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Class, strClase)
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Name, strNemotecnico)
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Id, "td" + IdNemotecnico + "_t")
         htmlTW.AddAttribute(HtmlTextWriterAttribute.Rows, NumFilas.ToString())
-        htmlTW.AddAttribute("onKeyUp", evento2)
-        htmlTW.AddAttribute("onKeyDown", evento1)
+        htmlTW.AddAttribute("onKeyUp", strOnKeyUp)
+        htmlTW.AddAttribute("onKeyDown", strOnKeyDown)
         If (tipo = HtmlGenEnum.SoloLectura) Then
             htmlTW.AddAttribute(HtmlTextWriterAttribute.ReadOnly, "readonly")
         End If
@@ -1989,8 +1981,6 @@ Public Class HtmlObjects
         Dim strType As String = "text"
         Dim strClase As String
         Dim strNemotecnico As String
-        Dim strSize As String = "50"
-        Dim strMaxlength As String = "50"
 
         Dim sw As New StringWriter()
         Dim htmlTW As New HtmlTextWriter(sw)
