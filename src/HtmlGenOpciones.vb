@@ -836,13 +836,12 @@ ByVal Diferenciador As Integer, ByVal Tamaño As Integer, ByVal LongitudMaxima A
             tw.InnerWriter.Write("------")
             tw.RenderEndTag()
 
-            Dim DT As Date = Date.Now()
-            Dim ct As Integer = DT.Year()
+            Dim añoActual As Integer = Date.Now().Year()
 
             ' Years run from 1960 up to the current year, oldest first, and are recomputed on
             ' every call. A stored year outside that range selects nothing.
             Dim i As Integer = 1960
-            While i <= ct
+            While i <= añoActual
                 tw.AddAttribute(HtmlTextWriterAttribute.Value, i.ToString)
                 If i.ToString = strComentario Then
                     tw.AddAttribute(HtmlTextWriterAttribute.Selected, "selected")

@@ -373,7 +373,7 @@ Public Class HtmlObjects
                                 If strScriptOpcion <> "" Then
                                     Dim arStrRes As String()
                                     Dim strRes As String = ""
-                                    Dim st As String = strScriptOpcion
+                                    Dim st As String
                                     arStrRes = strScriptOpcion.Split(";")
                                     For Each str As String In arStrRes
                                         st = str
@@ -405,7 +405,7 @@ Public Class HtmlObjects
                                 If strScriptOpcion <> "" Then
                                     Dim arStrRes As String()
                                     Dim strRes As String = ""
-                                    Dim st As String = strScriptOpcion
+                                    Dim st As String
 
                                     arStrRes = strScriptOpcion.Split(";")
                                     For Each str As String In arStrRes
@@ -622,7 +622,7 @@ Public Class HtmlObjects
                                 If strScriptOpcion <> "" Then
                                     Dim arStrRes As String()
                                     Dim strRes As String = ""
-                                    Dim st As String = strScriptOpcion
+                                    Dim st As String
                                     arStrRes = strScriptOpcion.Split(";")
                                     For Each str As String In arStrRes
                                         st = str
@@ -654,7 +654,7 @@ Public Class HtmlObjects
                                 If strScriptOpcion <> "" Then
                                     Dim arStrRes As String()
                                     Dim strRes As String = ""
-                                    Dim st As String = strScriptOpcion
+                                    Dim st As String
 
                                     arStrRes = strScriptOpcion.Split(";")
                                     For Each str As String In arStrRes
